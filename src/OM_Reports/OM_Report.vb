@@ -352,6 +352,19 @@ Partial Public Class OM_Report
     End Function
 
     ''' <summary>
+    ''' Stores strValue with its operation and task, and the message's user and time, on the
+    ''' connection keyed strUnqID (committed when the caller's Finally closes it).
+    ''' </summary>
+    Private Sub FnDBSet(ByVal strValue As String, ByVal strOprtn As String, ByVal strTask As String)
+        Try
+            objDB.FuncCreateConnection(strUnqID, strConn)
+            objDB.FuncSPRtnDS(strUnqID, "dbo.SAM_SInsDBSet", strValue, strOprtn, strTask, strUsrID, strDtTime)
+        Catch ex As Exception
+            Throw
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Part of the connection key in FnInitPage. Set it before calling that method.
     ''' </summary>
     Public Property ScrXmlCaption() As String

@@ -65,6 +65,7 @@ Namespace OM_Reports
                 ' creator is then called with.
                 objEXN.FuncCreateConnection(strUniqueID, strConnString)
                 strXMLMsg = objSeqCreator.GetNextValue(strUniqueID, strPurpose, "")
+                objEXN.FuncCloseConnection(strUniqueID)
                 dsID = objTDll.FnXMLToDS(strXMLMsg, "")
                 ' Only the Value column of the first row of the first table is returned, so an
                 ' empty result throws.
@@ -192,7 +193,7 @@ Namespace OM_Reports
             Return retValue
         End Function
 
-        Private Function FnGetXMLString() As DataSet
+        Private Function GetXMLData(ByVal strXmlMsg As String, ByVal strProcName As String) As String
             Dim colIds As Collection
             Dim colNms As Collection
             Dim ds As DataSet
@@ -203,7 +204,7 @@ Namespace OM_Reports
             Dim strId_Status As String
             Dim strPrcName As String
             ds = New DataSet
-            strPrcName = "dbo.SAM_SSelectReportMenu"
+            strPrcName = strProcName
 
             strId_Status = "Reports"
             colIds.Add(strId_Status, "Reports", , )
@@ -214,9 +215,9 @@ Namespace OM_Reports
             'Call the Create connection with the connectionstring
             objEXN.FuncCreateConnection("SQLXMLCORRES", strConnString)
 
-            ' The procedure is called with no parameters and its full result set is returned.
+            ' The procedure is called with no parameters and its full result set is returned as XML.
             ds = objEXN.FuncSPRtnDS("SQLXMLCORRES", strPrcName)
-            Return ds
+            Return objTDll.FnDSToXML(ds)
 
         End Function
 
@@ -270,8 +271,8 @@ Namespace OM_Reports
             ' The data layer is initialised before every list request.
             ObjWELNONO.FuncInitComp()
             Dim strListValue As String
-            ' strListValue is passed without a value, and the two trailing arguments are Nothing.
-            dsTempList = ObjWELNONO.FnRtnListItem(strPurpose, strListValue, Nothing, Nothing)
+            ' The list is read under the menu's connection key; the two trailing arguments are Nothing.
+            dsTempList = ObjWELNONO.FnRtnListItem("SQLXMLCORRES", strPurpose, Nothing, Nothing)
             Return objTDll.FnDSToXML(dsTempList)
         End Function
         Public Function FnCallFrmUIEvent(ByVal strXmlMsg As String _

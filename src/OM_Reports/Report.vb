@@ -135,7 +135,7 @@ Public Class Report
 
         If strDSreq = "Y" Then
             If IsNothing(strParameters) Then
-                p = 0
+                ReDim objParams1(0)
             Else
                 p = strParameters.Length - 1
                 ReDim Preserve objParams1(strParameters.Length)
@@ -324,8 +324,10 @@ Public Class Report
         Dim dsOutput1 As New DataSet
 
         strConn = objBConfg.GetCnStr
+        objTxn.FuncCreateConnection(StrUnqId, strConn)
         StrTxnFlg = "Y"
         Strvalues = objReports.FnGetdataForRptCode(StrUnqId, strReportCode)
+        objTxn.FuncCloseConnection(StrUnqId)
         StrTxnFlg = "N"
         If Strvalues(0) = "0" Then
             Exit Function

@@ -1,0 +1,47 @@
+Imports System.IO
+
+Public Class ReportTests
+    Private Const ReportFolder As String = "/tmp/welnono/Reports/"
+
+    Private Function NewReport(ByVal strFormat As String, ByVal strDSReq As String) As String
+        Dim strCode As String = NewId()
+        Exec("INSERT INTO dbo.SAM_tRptMaster VALUES (@p0, @p1, @p2, @p3, @p4)", strCode, "T" & strCode, "F" & strCode, strFormat, strDSReq)
+        Directory.CreateDirectory(ReportFolder)
+        Return strCode
+    End Function
+
+    <Fact>
+    Public Sub ViewReport_RendersParametersIntoReportFolder()
+        Dim strCode As String = NewReport("PDF", "Y")
+        Dim strRun() As String = RunExample("Report", "ViewReport", NewId(), strCode, "USR1", "@BrID=001", "@PrdID=PDC", "OPT")
+        Assert.EndsWith("/welnono/Reports/T" & strCode & "USR1.PDF" & vbLf, strRun(1))
+        Dim strText As String = File.ReadAllText(ReportFolder & "T" & strCode & "USR1.PDF")
+        Assert.Contains("Report: /WELNONO/F" & strCode & vbLf & "Format: PDF", strText)
+        Assert.Contains("BrID = 001" & vbLf & "PrdID = PDC" & vbLf & "p_ConString = Host=127.0.0.1", strText)
+    End Sub
+
+    <Fact>
+    Public Sub ViewReport_DataSourceWithoutParameters()
+        Dim strCode As String = NewReport("CSV", "Y")
+        Assert.EndsWith("/welnono/Reports/T" & strCode & "USR1.csv" & vbLf, RunExample("Report", "ViewReport", NewId(), strCode, "USR1")(1))
+        Assert.Contains("p_ConString = ", File.ReadAllText(ReportFolder & "T" & strCode & "USR1.csv"))
+    End Sub
+
+    <Fact>
+    Public Sub ViewReport_UnknownCodeOrTitleOutOfFolderRaises()
+        Assert.Equal({"1", "", "error: ReportCode is not valid." & vbLf}, RunExample("Report", "ViewReport", NewId(), NewId(), "USR1"))
+        Assert.Equal({"1", "", "error: Report file name is not valid." & vbLf}, RunExample("Report", "ViewReport", NewId(), NewReport("PDF", "N"), "/../../x"))
+    End Sub
+
+    <Fact>
+    Public Sub FnCusEnqRpt_RendersIntoOutputFolder()
+        Dim strCode As String = NewReport("PDF", "N")
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), NewId()) & "/"
+        Directory.CreateDirectory(strFolder)
+        Assert.Equal("\welnono\RegularReports\Daily.PDF" & vbLf, RunExample("Report", "FnCusEnqRpt", "1", NewId(), "R1", strCode, strFolder, "Daily", "Format=PDF", "BrID=001")(1))
+        Dim strText As String = File.ReadAllText(strFolder & "Daily.PDF")
+        Assert.Contains("Report: /WELNONO/F" & strCode & vbLf & "Format: HTML", strText)
+        Assert.Contains("Format = PDF" & vbLf & "BrID = 001", strText)
+        Assert.Equal("(Nothing)" & vbLf, RunExample("Report", "FnCusEnqRpt", "1", NewId(), "R1", NewId(), strFolder, "Daily", "Format=PDF")(1))
+    End Sub
+End Class
