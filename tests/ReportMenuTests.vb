@@ -34,8 +34,7 @@ Public Class ReportMenuTests
     <Fact>
     Public Sub FnGenWinID_SuccessiveNumbers()
         Dim strPurpose As String = NewId()
-        Dim objScreen As OM_ReportMenu = NewScreen()
-        Assert.Equal("1", objScreen.FnGenWinID(NewId(), strPurpose))
+        Assert.Equal("1", NewScreen().FnGenWinID(NewId(), strPurpose))
         Assert.Equal("2", NewScreen().FnGenWinID(NewId(), strPurpose))
     End Sub
 
