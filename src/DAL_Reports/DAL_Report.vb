@@ -23,7 +23,7 @@ Namespace DAL_Reports
         Private Function FnRunOwn(ByVal strProcName As String, ByVal ParamArray objValues() As Object) As DataSet
             Dim strKey As String = Guid.NewGuid.ToString
             Try
-                objDB.FuncCreateConnection(strKey, New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr)
+                objDB.FuncCreateConnection(strKey, objDB.FuncGetConnString)
                 Return objDB.FuncSPRtnDS(strKey, strProcName, objValues)
             Catch ex As Exception
                 Throw

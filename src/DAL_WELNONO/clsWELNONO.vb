@@ -9,7 +9,7 @@ Namespace DAL_WELNONO
         ''' Reads the connection string the list requests use.
         ''' </summary>
         Public Function FuncInitComp() As Boolean
-            strConnString = New WELNONOFRW.FRW.CBS_Config.CBS_Config().GetCnStr
+            strConnString = objDB.FuncGetConnString
             Return True
         End Function
 

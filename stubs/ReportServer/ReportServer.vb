@@ -3,7 +3,6 @@
 ' Render, GetExecutionInfo; RptWSCall: Render), keeps an execution's report path and parameters
 ' between calls, and renders a plain text document from the report path, format and parameter values.
 '   mono ReportServer.exe http://127.0.0.1:8089/
-Imports System.IO
 Imports System.Net
 Imports System.Text
 Imports System.Xml
@@ -63,10 +62,7 @@ Module ReportServer
                 colExec(strId) = objExec
                 Return FnExecEnvelope(strId, "LoadReportResponse", FnExecInfo(strId, objExec))
             Case NsExec & " SetExecutionParameters"
-                objExec.Parameters.Clear()
-                For Each objParam As XmlNode In objCall.SelectNodes("e:Parameters/e:ParameterValue", objNs)
-                    objExec.Parameters.Add(FnText(objParam, "e:Name", objNs) & " = " & FnText(objParam, "e:Value", objNs))
-                Next
+                objExec.Parameters = FnParams(objCall, "e", objNs)
                 Return FnExecEnvelope(strId, "SetExecutionParametersResponse", FnExecInfo(strId, objExec))
             Case NsExec & " Render"
                 Dim strFormat As String = FnText(objCall, "e:Format", objNs)
@@ -74,14 +70,21 @@ Module ReportServer
             Case NsExec & " GetExecutionInfo"
                 Return FnExecEnvelope(strId, "GetExecutionInfoResponse", FnExecInfo(strId, objExec))
             Case NsRs & " Render"
-                Dim colParams As New List(Of String)
-                For Each objParam As XmlNode In objCall.SelectNodes("r:Parameters/r:ParameterValue", objNs)
-                    colParams.Add(FnText(objParam, "r:Name", objNs) & " = " & FnText(objParam, "r:Value", objNs))
-                Next
-                Dim strBody As String = "<RenderResponse xmlns=""" & NsRs & """><Result>" & FnRender(FnText(objCall, "r:Report", objNs), FnText(objCall, "r:Format", objNs), colParams) & "</Result><Encoding>utf-8</Encoding><MimeType>text/plain</MimeType></RenderResponse>"
+                Dim strBody As String = "<RenderResponse xmlns=""" & NsRs & """><Result>" & FnRender(FnText(objCall, "r:Report", objNs), FnText(objCall, "r:Format", objNs), FnParams(objCall, "r", objNs)) & "</Result><Encoding>utf-8</Encoding><MimeType>text/plain</MimeType></RenderResponse>"
                 Return FnEnvelope("<SessionHeader xmlns=""" & NsRs & """><SessionId>" & Guid.NewGuid.ToString("N") & "</SessionId></SessionHeader>", strBody)
         End Select
         Throw New Exception("Operation " & objCall.LocalName & " is not served here.")
+    End Function
+
+    ''' <summary>
+    ''' The call's Parameters/ParameterValue entries as "Name = Value", in the order sent.
+    ''' </summary>
+    Private Function FnParams(ByVal objCall As XmlNode, ByVal strPrefix As String, ByVal objNs As XmlNamespaceManager) As List(Of String)
+        Dim colParams As New List(Of String)
+        For Each objParam As XmlNode In objCall.SelectNodes(strPrefix & ":Parameters/" & strPrefix & ":ParameterValue", objNs)
+            colParams.Add(FnText(objParam, strPrefix & ":Name", objNs) & " = " & FnText(objParam, strPrefix & ":Value", objNs))
+        Next
+        Return colParams
     End Function
 
     ''' <summary>
