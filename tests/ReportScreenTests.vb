@@ -69,13 +69,16 @@ Public Class ReportScreenTests
         strResult = NewScreen().FnCallUpdateUIEvent(strMsg.Replace("<PK_ID>" & strPKID & "<", "<PK_ID>" & strLast & "<"), "btnPrint", "Click")
         Assert.Equal("0", strResult(0))
         Assert.Equal("V017", Field(strResult(1), "/ERRMSG/MSG/CODE"))
+        Assert.ThrowsAny(Of Exception)(Function() NewScreen().FnCallUpdateUIEvent(strMsg.Replace("<PK_ID>" & strPKID & "</PK_ID>", ""), "btnPrint", "Click"))
     End Sub
 
     <Fact>
     Public Sub FnCallAssignUIEvent_StoresInvisibleButton()
         Dim strPKID As String = Nothing
         Dim strMsg As String = ChequeMessage(strPKID)
-        NewScreen().FnCallAssignUIEvent(strMsg, "btnFetch", "Click")
+        Dim strResult() As String = NewScreen().FnCallAssignUIEvent(strMsg, "btnFetch", "Click")
+        Assert.Equal("-1", strResult(0))
+        Assert.Equal("btnPrint", Field(strResult(1), "/MESSAGE/DETAIL/TBLCONTROLDEF/Invisiblebtn"))
         Dim strDtTime As String = Field(strMsg, "/MESSAGE/EVENTVAR/evDateTime")
         Assert.Equal("btnPrint|A|DDP|U1", Exec("SELECT Value || '|' || Oprtn || '|' || Task || '|' || UsrID FROM dbo.SAM_tDBSet WHERE DateTime = @p0", strDtTime))
     End Sub

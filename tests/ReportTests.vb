@@ -13,11 +13,13 @@ Public Class ReportTests
     <Fact>
     Public Sub ViewReport_RendersParametersIntoReportFolder()
         Dim strCode As String = NewReport("PDF", "Y")
-        Dim strRun() As String = RunExample("Report", "ViewReport", NewId(), strCode, "USR1", "@BrID=001", "@PrdID=PDC", "OPT")
+        Dim strUnqId As String = NewId()
+        Dim strRun() As String = RunExample("Report", "ViewReport", strUnqId, strCode, "USR1", "@BrID=001", "@PrdID=PDC", "@Branch=R&D", "OPT")
         Assert.EndsWith("/welnono/Reports/T" & strCode & "USR1.PDF" & vbLf, strRun(1))
         Dim strText As String = File.ReadAllText(ReportFolder & "T" & strCode & "USR1.PDF")
         Assert.Contains("Report: /WELNONO/F" & strCode & vbLf & "Format: PDF", strText)
-        Assert.Contains("BrID = 001" & vbLf & "PrdID = PDC" & vbLf & "p_ConString = Host=127.0.0.1", strText)
+        Assert.Contains("BrID = 001" & vbLf & "PrdID = PDC" & vbLf & "Branch = R&D" & vbLf & "p_ConString = Host=127.0.0.1", strText)
+        Assert.EndsWith("<@Branch>R&amp;D</@Branch></TBLCONTROL>", Exec("SELECT ParamXml FROM dbo.SAM_tRptRequest WHERE UnqID = @p0", strUnqId))
     End Sub
 
     <Fact>
@@ -28,9 +30,12 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub ViewReport_UnknownCodeOrTitleOutOfFolderRaises()
+    Public Sub ViewReport_UnknownCodeTitleOutOfFolderOrUnwritableRaises()
         Assert.Equal({"1", "", "error: ReportCode is not valid." & vbLf}, RunExample("Report", "ViewReport", NewId(), NewId(), "USR1"))
         Assert.Equal({"1", "", "error: Report file name is not valid." & vbLf}, RunExample("Report", "ViewReport", NewId(), NewReport("PDF", "N"), "/../../x"))
+        Dim strCode As String = NewId()
+        Exec("INSERT INTO dbo.SAM_tRptMaster VALUES (@p0, @p1, @p2, 'PDF', 'N')", strCode, "NoFolder/T" & strCode, "F" & strCode)
+        Assert.StartsWith("error: Could not find a part of the path", RunExample("Report", "ViewReport", NewId(), strCode, "USR1")(2))
     End Sub
 
     <Fact>
@@ -43,5 +48,7 @@ Public Class ReportTests
         Assert.Contains("Report: /WELNONO/F" & strCode & vbLf & "Format: HTML", strText)
         Assert.Contains("Format = PDF" & vbLf & "BrID = 001", strText)
         Assert.Equal("(Nothing)" & vbLf, RunExample("Report", "FnCusEnqRpt", "1", NewId(), "R1", NewId(), strFolder, "Daily", "Format=PDF")(1))
+        Assert.Equal("\welnono\RegularReports\Weekly.PDF" & vbLf, RunExample("Report", "FnCusEnqRpt", "1", NewId(), "R1", strCode, strFolder, "Weekly")(1))
+        Assert.StartsWith("error: Could not find a part of the path", RunExample("Report", "FnCusEnqRpt", "1", NewId(), "R1", strCode, strFolder & "NoFolder/", "Daily", "Format=PDF")(2))
     End Sub
 End Class

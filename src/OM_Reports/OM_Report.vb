@@ -104,14 +104,14 @@ Partial Public Class OM_Report
                 End If
 
                 ' A blank product from the lookup leaves the screen's own PrdID unchanged.
-                If DSPrdid.Tables("Table").Rows(0)("PrdID") Is Nothing OrElse DSPrdid.Tables("Table").Rows(0)("PrdID") = "" Then
+                If IsDBNull(DSPrdid.Tables("Table").Rows(0)("PrdID")) OrElse DSPrdid.Tables("Table").Rows(0)("PrdID") = "" Then
                 Else
                     dsnew.Tables("TBLCONTROL").Rows(0)("PrdID") = DSPrdid.Tables("Table").Rows(0)("PrdID")
                 End If
                 ' DPrdID is copied only when both the screen table and the lookup result have that
                 ' column.
                 If dsnew.Tables("TBLCONTROL").Columns.Contains("DPrdID") And DSPrdid.Tables("Table").Columns.Contains("DPrdID") Then
-                    If DSPrdid.Tables("Table").Rows(0)("DPrdID") Is Nothing OrElse DSPrdid.Tables("Table").Rows(0)("DPrdID") = "" Then
+                    If IsDBNull(DSPrdid.Tables("Table").Rows(0)("DPrdID")) OrElse DSPrdid.Tables("Table").Rows(0)("DPrdID") = "" Then
                     Else
                         dsnew.Tables("TBLCONTROL").Rows(0)("DPrdID") = DSPrdid.Tables("Table").Rows(0)("DPrdID")
                     End If
@@ -293,13 +293,17 @@ Partial Public Class OM_Report
         Try
             FnAssgnEvToStr(strXmlMsg, ColnEntVar, dsobj)
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            Dim StrXmlMsgres(2) As String
             If CtlID = "btnFetch" Then
                 Dim DsItem As New DataSet
                 Dim StrOption(6) As String
                 Dim Invisiblebtn As String
                 Invisiblebtn = ds.Tables("TBLCONTROLDEF").Rows(0)("Invisiblebtn")
                 FnDBSet(Invisiblebtn, "A", "DDP")
+                StrXmlMsgres(0) = "-1"
             End If
+            StrXmlMsgres(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
+            Return StrXmlMsgres
         Catch ex As Exception
             Throw
         Finally
@@ -348,6 +352,9 @@ Partial Public Class OM_Report
             ' through FuncSetXMLString. If CtgId is not btnPrint, both elements are Nothing.
             FnCallUpdateUIEvent = StrOption
         Catch ex As Exception
+            Throw
+        Finally
+            objDB.FuncCloseConnection(strUnqID)
         End Try
     End Function
 

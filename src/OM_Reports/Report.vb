@@ -150,9 +150,9 @@ Public Class Report
         End If
 
         strxml = ""
-        strxml = "<TBLCONTROL>" & "<StrUnqId>" & StrUnqId & "</StrUnqId><strReportCode>" & strReportCode & "</strReportCode><UserID>" & UserID & "</UserID><strOption>" & strOption & "</strOption><strRptFormat>" & strRptFormat & "</strRptFormat><PRCTYPE>Generation</PRCTYPE>"
+        strxml = "<TBLCONTROL>" & "<StrUnqId>" & System.Security.SecurityElement.Escape(StrUnqId) & "</StrUnqId><strReportCode>" & System.Security.SecurityElement.Escape(strReportCode) & "</strReportCode><UserID>" & System.Security.SecurityElement.Escape(UserID) & "</UserID><strOption>" & System.Security.SecurityElement.Escape(strOption) & "</strOption><strRptFormat>" & System.Security.SecurityElement.Escape(strRptFormat) & "</strRptFormat><PRCTYPE>Generation</PRCTYPE>"
         For i = 0 To p
-            strxml = strxml & "<" & strParameters(i).Split("=")(0) & ">" & strParameters(i).Split("=")(1) & "</" & strParameters(i).Split("=")(0) & ">"
+            strxml = strxml & "<" & strParameters(i).Split("=")(0) & ">" & System.Security.SecurityElement.Escape(strParameters(i).Split("=")(1)) & "</" & strParameters(i).Split("=")(0) & ">"
         Next
         strxml = strxml & "</TBLCONTROL>"
         'fill input parameters values, name
@@ -242,6 +242,7 @@ Public Class Report
             Console.WriteLine("Execution date and time: {0}", ei.ExecutionDateTime)
         Catch ex As System.Web.Services.Protocols.SoapException
             Console.WriteLine(ex.Detail.OuterXml)
+            Throw
         End Try
 
         Try
@@ -252,13 +253,13 @@ Public Class Report
             stream = System.IO.File.Create(ReportFilePath1, result.Length)
             stream.Write(result, 0, result.Length)
             stream.Close()
+            Return ReportOutputPath1
+        Catch exp As Exception
+            Throw
+        Finally
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) Then
                 ObjIMP.Logoff()
             End If
-            Return ReportOutputPath1
-        Catch exp As Exception
-
-        Finally
             rsExec = Nothing
             result = Nothing
             ei = Nothing
@@ -301,7 +302,7 @@ Public Class Report
             objParams(i).Value = strParameters(i).Split("=")(1)
         Next
 
-        Dim format As String = objParams(0).Value
+        Dim format As String = If(p >= 0, objParams(0).Value, Nothing)
         Dim renderFormat As String = "HTML"
         Dim historyID As String = Nothing
         Dim deviceinfo As String = "<DeviceInfo><Toolbar>False</Toolbar></DeviceInfo>"
@@ -335,6 +336,7 @@ Public Class Report
             Try
                 dsOutput1 = objTheDll.FnXMLToDS(Strvalues(1), "")
             Catch
+                Throw
             End Try
         End If
 
@@ -377,6 +379,7 @@ Public Class Report
             If StrTxnFlg = "Y" Then
                 objTxn.FuncCloseConnection(StrUnqId)
             End If
+            Throw
         End Try
 
         Try
@@ -387,13 +390,15 @@ Public Class Report
             stream = System.IO.File.Create(strOutputFilePath, result.Length)
             stream.Write(result, 0, result.Length)
             stream.Close()
-            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) Then
-                ObjIMP.Logoff()
-            End If
             strOutputFilePath = "\welnono\RegularReports\" & RptTitle.Trim & ".PDF"
             Return strOutputFilePath
         Catch exp As Exception
             EventLog.WriteEntry("TTErrorLog", exp.Message)
+            Throw
+        Finally
+            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) Then
+                ObjIMP.Logoff()
+            End If
         End Try
     End Function
 
