@@ -234,27 +234,27 @@ Partial Public Class OM_Report
     Public Function FnCallFrmUIEvent(ByVal strXmlMsg As String, ByVal CtlID As String, ByVal EventName As String, Optional ByVal AllowOverride As Boolean = False) As String()
         Try
             Dim StrXmlMsgres(2) As String
+            Dim AcctId As String
             Dim BrId As String
-            Dim BrID1 As String
             Dim PrdId As String
             ' Must run first: it sets strUnqID and strConn, which the connection calls below and
             ' in Finally depend on.
             FnAssgnEvToStr(strXmlMsg, ColnEntVar, dsobj)
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             Dim StrOption(3) As String
-            Dim Str1 As String
+            Dim BankId As String
             If CtlID = "btnFetch" Then
                 ' The branch comes from TBLCONTROL. Product, account and bank come from row 0 of
-                ' SAM_tPdcChequeDetls. BrId holds the account ID.
-                BrID1 = ds.Tables("TBLCONTROL").Rows(0)("BrID")
+                ' SAM_tPdcChequeDetls.
+                BrId = ds.Tables("TBLCONTROL").Rows(0)("BrID")
                 PrdId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("PrdID")
-                BrId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("AcctID")
-                Str1 = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("BankID")
+                AcctId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("AcctID")
+                BankId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("BankID")
                 strscreenxml = objTDll.FnDSToXML(ds)
                 Dim DSGrid As New DataSet
                 objDB.FuncCreateConnection(strUnqID, strConn)
                 ' Arguments are positional: branch, product, account, bank.
-                StrOption = objReports.FnGetSelectGridValues(BrID1, PrdId, BrId, Str1)
+                StrOption = objReports.FnGetSelectGridValues(BrId, PrdId, AcctId, BankId)
                 ' Only "-1" counts as success, with the grid XML in element 1. Any other status is
                 ' reported as the V017 validation message.
                 If StrOption(0) = "-1" Then
@@ -317,7 +317,7 @@ Partial Public Class OM_Report
         Try
             Dim StrBrId As String
             Dim StrXmlMsgres(2) As String
-            Dim BrId As String
+            Dim AcctId As String
             Dim PrdId As String
             Dim PK_ID As String
             FnAssgnEvToStr(strXmlMsg, ColnEntVar, dsobj)
@@ -329,9 +329,9 @@ Partial Public Class OM_Report
                 ' "BrId" resolves to the same column as "BrID".
                 StrBrId = ds.Tables("TBLCONTROL").Rows(0)("BrId")
                 PrdId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("PrdID")
-                BrId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("AcctID")
-                Dim Str1 As String
-                Str1 = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("BankID")
+                AcctId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("AcctID")
+                Dim BankId As String
+                BankId = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("BankID")
                 PK_ID = ds.Tables("SAM_tPdcChequeDetls").Rows(0)("PK_ID")
                 strscreenxml = objTDll.FnDSToXML(ds)
                 Dim DSGrid As New DataSet
@@ -339,7 +339,7 @@ Partial Public Class OM_Report
                 ' The cheque identified by PK_ID is updated first. The grid is then queried again
                 ' with the same four filters as btnFetch.
                 StrItemOption = objReports.FnUpdateNonPrintedValues(PK_ID)
-                StrOption = objReports.FnGetSelectGridValues(StrBrId, PrdId, BrId, Str1)
+                StrOption = objReports.FnGetSelectGridValues(StrBrId, PrdId, AcctId, BankId)
                 ' Unlike the fetch path, only a status of "0" is treated as no records here.
                 If StrOption(0) = "0" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")

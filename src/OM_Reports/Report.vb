@@ -118,34 +118,34 @@ Public Class Report
         End If
         Dim strValues(2) As String
         Dim dsOutput As New DataSet
-        Dim tstring(), strDBName, strTableinfo As String
+        Dim strDSreqValues(), strDBName, strTableinfo As String
         Dim strxml1, strxml As String
         Dim i As Integer
 
         Dim strDSreq As String = "N"
-        tstring = objReports.Fn_Rpt_sGetIsDSRequired(StrUnqId, strReportCode, strOption)
-        If tstring(0) = "-1" Then
-            dsOutput = objTheDll.FnXMLToDS(tstring(1), "")
+        strDSreqValues = objReports.Fn_Rpt_sGetIsDSRequired(StrUnqId, strReportCode, strOption)
+        If strDSreqValues(0) = "-1" Then
+            dsOutput = objTheDll.FnXMLToDS(strDSreqValues(1), "")
             If Not IsDBNull(dsOutput.Tables(0).Rows(0).Item("isDSreq")) Then
                 strDSreq = dsOutput.Tables(0).Rows(0).Item("isDSreq")
             End If
         End If
 
-        Dim objParams1(p) As RptWSExecCall.ParameterValue
+        Dim objParams(p) As RptWSExecCall.ParameterValue
 
         If strDSreq = "Y" Then
             If IsNothing(strParameters) Then
-                ReDim objParams1(0)
+                ReDim objParams(0)
             Else
                 p = strParameters.Length - 1
-                ReDim Preserve objParams1(strParameters.Length)
+                ReDim Preserve objParams(strParameters.Length)
             End If
         Else
             If IsNothing(strParameters) Then
                 p = -1
             Else
                 p = strParameters.Length - 1
-                ReDim Preserve objParams1(strParameters.Length - 1)
+                ReDim Preserve objParams(strParameters.Length - 1)
             End If
         End If
 
@@ -199,15 +199,15 @@ Public Class Report
         Dim Params As String
         Params = ""
         For i = 0 To p
-            objParams1(i) = New RptWSExecCall.ParameterValue
-            objParams1(i).Name = strParameters(i).Split("=")(0)
-            objParams1(i).Name = Right(objParams1(i).Name, objParams1(i).Name.Length - 1)
-            objParams1(i).Value = strParameters(i).Split("=")(1)
+            objParams(i) = New RptWSExecCall.ParameterValue
+            objParams(i).Name = strParameters(i).Split("=")(0)
+            objParams(i).Name = Right(objParams(i).Name, objParams(i).Name.Length - 1)
+            objParams(i).Value = strParameters(i).Split("=")(1)
         Next
         If strDSreq = "Y" Then
-            objParams1(i) = New RptWSExecCall.ParameterValue
-            objParams1(i).Name = "p_ConString"
-            objParams1(i).Value = strDBConnStr
+            objParams(i) = New RptWSExecCall.ParameterValue
+            objParams(i).Name = "p_ConString"
+            objParams(i).Value = strDBConnStr
         End If
 
         Dim Credentials() As RptWSExecCall.DataSourceCredentials = Nothing
@@ -226,7 +226,7 @@ Public Class Report
 
         rsExec.ExecutionHeaderValue = execHeader
         ei = rsExec.LoadReport(strparam, historyID)
-        rsExec.SetExecutionParameters(objParams1, "en-us")
+        rsExec.SetExecutionParameters(objParams, "en-us")
 
         rsExec.Timeout = 300000
 
@@ -322,7 +322,7 @@ Public Class Report
 
         Dim Strvalues() As String
         ReDim Strvalues(2)
-        Dim dsOutput1 As New DataSet
+        Dim dsOutput As New DataSet
 
         strConn = objBConfg.GetCnStr
         objTxn.FuncCreateConnection(StrUnqId, strConn)
@@ -334,17 +334,17 @@ Public Class Report
             Exit Function
         Else
             Try
-                dsOutput1 = objTheDll.FnXMLToDS(Strvalues(1), "")
+                dsOutput = objTheDll.FnXMLToDS(Strvalues(1), "")
             Catch
                 Throw
             End Try
         End If
 
-        If IsNothing(dsOutput1) Then
+        If IsNothing(dsOutput) Then
             Err.Raise(-2147220984, "ReportClass", "No records.")
         End If
 
-        If dsOutput1.Tables(0).Rows.Count < 1 Then
+        If dsOutput.Tables(0).Rows.Count < 1 Then
             Err.Raise(-2147220984, "ReportClass", "ReportCode is not valid.")
         End If
 
@@ -361,8 +361,8 @@ Public Class Report
             Err.Raise(-2147220984, "ReportClass", "Report file name is not valid.")
         End If
 
-        If Not IsDBNull(dsOutput1.Tables(0).Rows(0).Item("ReportFile")) Then
-            ReportName = dsOutput1.Tables(0).Rows(0).Item("ReportFile")
+        If Not IsDBNull(dsOutput.Tables(0).Rows(0).Item("ReportFile")) Then
+            ReportName = dsOutput.Tables(0).Rows(0).Item("ReportFile")
         End If
 
         Dim strRptServerPath As String = ConfigurationSettings.AppSettings.Get("RptServerPath")
