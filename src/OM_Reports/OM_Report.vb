@@ -268,7 +268,6 @@ Partial Public Class OM_Report
                 Else
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")
                     StrOption(1) = strerrmsg
-                    strerrmsg = StrOption(1)
                     StrOption(0) = "0"
                 End If
             End If
@@ -344,7 +343,6 @@ Partial Public Class OM_Report
                 If StrOption(0) = "0" Then
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTDll.FNReadResource("V017", strLang, "MSG"), "")
                     StrOption(1) = strerrmsg
-                    strerrmsg = StrOption(1)
                     StrOption(0) = "0"
                 End If
             End If

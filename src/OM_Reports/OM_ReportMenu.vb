@@ -202,9 +202,7 @@ Namespace OM_Reports
             colNms = New Collection
 
             Dim strId_Status As String
-            Dim strPrcName As String
             ds = New DataSet
-            strPrcName = strProcName
 
             strId_Status = "Reports"
             colIds.Add(strId_Status, "Reports", , )
@@ -216,7 +214,7 @@ Namespace OM_Reports
             objEXN.FuncCreateConnection("SQLXMLCORRES", strConnString)
 
             ' The procedure is called with no parameters and its full result set is returned as XML.
-            ds = objEXN.FuncSPRtnDS("SQLXMLCORRES", strPrcName)
+            ds = objEXN.FuncSPRtnDS("SQLXMLCORRES", strProcName)
             Return objTDll.FnDSToXML(ds)
 
         End Function
@@ -233,9 +231,7 @@ Namespace OM_Reports
             Dim strTreeValue, ControlSPNAme As String
             Dim StrError As String
 
-            Dim Corresxml As String = strXmlMsg
             dsData = New DataSet
-            retValue = New String(2) {}
             ' The dataset name is set before parsing so the detail data comes back under DETAIL.
             dsData.DataSetName = "DETAIL"
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColEntity, dsData, StrError, _ScrXmlSchema)
@@ -247,7 +243,7 @@ Namespace OM_Reports
                 ControlSPNAme = dsData.Tables("TBLCONTROL").Rows(0)("StoredProcName")
                 ' The untouched incoming message is passed along with the procedure name, and the
                 ' result lands in row 0 of the first table.
-                dsData.Tables(0).Rows(0)("TreeValue_TreeData") = GetXMLData(Corresxml, ControlSPNAme)
+                dsData.Tables(0).Rows(0)("TreeValue_TreeData") = GetXMLData(strXmlMsg, ControlSPNAme)
             End If
 
             retValue(0) = -1
@@ -267,10 +263,8 @@ Namespace OM_Reports
         End Function
         Public Function FnRtnListItem(ByVal strPurpose As String, ByVal strXml As String) As String
             Dim dsTempList As New DataSet
-            dsTempList = New DataSet
             ' The data layer is initialised before every list request.
             ObjWELNONO.FuncInitComp()
-            Dim strListValue As String
             ' The list is read under the menu's connection key; the two trailing arguments are Nothing.
             dsTempList = ObjWELNONO.FnRtnListItem("SQLXMLCORRES", strPurpose, Nothing, Nothing)
             Return objTDll.FnDSToXML(dsTempList)

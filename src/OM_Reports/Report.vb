@@ -149,7 +149,6 @@ Public Class Report
             End If
         End If
 
-        strxml = ""
         strxml = "<TBLCONTROL>" & "<StrUnqId>" & System.Security.SecurityElement.Escape(StrUnqId) & "</StrUnqId><strReportCode>" & System.Security.SecurityElement.Escape(strReportCode) & "</strReportCode><UserID>" & System.Security.SecurityElement.Escape(UserID) & "</UserID><strOption>" & System.Security.SecurityElement.Escape(strOption) & "</strOption><strRptFormat>" & System.Security.SecurityElement.Escape(strRptFormat) & "</strRptFormat><PRCTYPE>Generation</PRCTYPE>"
         For i = 0 To p
             strxml = strxml & "<" & strParameters(i).Split("=")(0) & ">" & System.Security.SecurityElement.Escape(strParameters(i).Split("=")(1)) & "</" & strParameters(i).Split("=")(0) & ">"
