@@ -148,13 +148,12 @@ Partial Public Class OM_Report
         End Try
     End Function
     ''' <summary>
-    ''' Echoes the incoming XML unchanged with a "-1" status. The Integer -1 is stored as the string
-    ''' "-1".
+    ''' Echoes the incoming XML unchanged with a "-1" status.
     ''' </summary>
     Public Function FnFetchFrmDB(ByVal strXml As String) As String()
         Try
             Dim StrsrReturn(2) As String
-            StrsrReturn(0) = -1 'Return (success/Failure)
+            StrsrReturn(0) = "-1" 'Return (success/Failure)
             StrsrReturn(1) = strXml 'Xml String
             Return StrsrReturn
         Catch ex As Exception

@@ -100,8 +100,8 @@ Namespace OM_Reports
             ' screen.
             objWELNONOGEN.FnChngEntColValues(ColEntity, "evRecStatus", "Approved")
 
-            ' The status is stored as the string "-1"; element 2 of the result is left Nothing.
-            retValue(0) = -1
+            ' Element 2 of the result is left Nothing.
+            retValue(0) = "-1"
             retValue(1) = objXMLMsg.FuncSetXMLString(ColEntity, dsData, StrError)
             Return retValue
         End Function
@@ -166,7 +166,7 @@ Namespace OM_Reports
             objXMLMsg.FuncGetXMLString(strXmlMsg, ColEntity, dsData, StrError, _ScrXmlSchema)
 
             ' The message is parsed and returned unchanged with status -1.
-            retValue(0) = -1
+            retValue(0) = "-1"
             retValue(1) = objXMLMsg.FuncSetXMLString(ColEntity, dsData, StrError)
             Return retValue
         End Function
@@ -185,9 +185,9 @@ Namespace OM_Reports
             ' The status is -1 when override is allowed and 1 otherwise; the message itself is
             ' only parsed and re-serialised.
             If blnAllowOverride Then
-                retValue(0) = -1
+                retValue(0) = "-1"
             Else
-                retValue(0) = 1
+                retValue(0) = "1"
             End If
             retValue(1) = objXMLMsg.FuncSetXMLString(ColEntity, dsData, StrError)
             Return retValue
@@ -246,7 +246,7 @@ Namespace OM_Reports
                 dsData.Tables(0).Rows(0)("TreeValue_TreeData") = GetXMLData(strXmlMsg, ControlSPNAme)
             End If
 
-            retValue(0) = -1
+            retValue(0) = "-1"
             retValue(1) = objXMLMsg.FuncSetXMLString(ColEntity, dsData, StrError)
             Return retValue
 
